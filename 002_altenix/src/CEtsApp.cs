@@ -100,6 +100,29 @@ namespace altenix
         }
 
         /// <summary>
+        /// search the children of a node for an element whose attribute has the given value; if not found add a
+        /// copy of the template with that value. The element is marked with BRIMENIX, since the caller changes it
+        /// </summary>
+        /// <param name="parent">the node to be searched within</param>
+        /// <param name="elementName">name of the element to be searched for</param>
+        /// <param name="key">name of the attribute that identifies the element</param>
+        /// <param name="value">value of that attribute</param>
+        /// <param name="template">the element to be copied if not found</param>
+        /// <returns></returns>
+        public static XElement Xml_GetOrAddElement(XElement parent, string elementName, string key, string value, XElement template)
+        {
+            XElement element = parent.Elements().FirstOrDefault(e => e.Name.LocalName == elementName && (string)e.Attribute(key) == value);
+            if (element == null)
+            {
+                element = new XElement(template);
+                element.SetAttributeValue(key, value);
+                parent.Add(element);
+            }
+            element.SetAttributeValue("BRIMENIX", "1");
+            return element;
+        }
+
+        /// <summary>
         /// initialize all the global variables in order to get an empty space. Otherwise errors will occur if processing several files continuously! 
         /// </summary>
         public static void InitGlobalVariables()

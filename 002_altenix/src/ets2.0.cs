@@ -27,8 +27,8 @@ namespace altenix
                 string assemblyPath = Assembly.GetAssembly(typeof(CIni)).Location;
                 string directory = Path.GetDirectoryName(assemblyPath);
                 string baseName = Path.GetFileNameWithoutExtension(assemblyPath);
-                // The configuration is read from an XML file named after the ToolKit assembly, in
-                // the same folder.
+                // The configuration is read from an XML file named after the assembly that holds
+                // CIni (altenix.xml), in the same folder.
                 string configFile = directory + "\\" + baseName + ".xml";
                 versionText.Text = "Version: " + Assembly.GetExecutingAssembly().GetName().Version.ToString();
                 Globals.config = CXmlBase<CIni>.Read(configFile);
