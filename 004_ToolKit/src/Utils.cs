@@ -233,7 +233,7 @@ namespace ToolKit
         /// </summary>
         public static bool IsBetween(IComparable val, IComparable lower, IComparable upper, bool RealBetween = false)
         {
-            return (RealBetween) ? ((lower.CompareTo(val) == -1) && (upper.CompareTo(val) == 1)) : (((lower.CompareTo(val) <= 0) && !(upper.CompareTo(val) < 0)));
+            return (RealBetween) ? ((lower.CompareTo(val) < 0) && (upper.CompareTo(val) > 0)) : (((lower.CompareTo(val) <= 0) && !(upper.CompareTo(val) < 0)));
 
         }
     }

@@ -55,6 +55,7 @@ public class ToolKitTests {
     Assert.False(Utils.IsBetween(6, 1, 5));
     Assert.False(Utils.IsBetween(5, 1, 5, true));
     Assert.True(Utils.IsBetween(4, 1, 5, true));
+    Assert.True(Utils.IsBetween('c', 'a', 'z', true));
     Assert.True(Utils.IsArrayEqual<int>(null, null));
     Assert.False(Utils.IsArrayEqual(null, new[] { 1 }));
     Assert.False(Utils.IsArrayEqual(new[] { 1 }, null));
